@@ -14,7 +14,7 @@ Module Config
     ''' </summary>
     Sub Load()
         ' The config file lives beside the executing assembly, not in the working directory.
-        Dim XmlConfig As New XmlDocument, ConfigPath As String = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.GetName.CodeBase) & "\CalcConfig.xml"
+        Dim XmlConfig As New XmlDocument, ConfigPath As String = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly.Location) & "\CalcConfig.xml"
         ' When the file is missing, defaults are written and then read back below, so first-run
         ' and user files share one parsing path.
         If Not File.Exists(ConfigPath) Then

@@ -398,7 +398,7 @@ Public Class Main
         _FormulaX = -1
     End Sub
     Private Sub ResultDraw()
-        Using ResultImage As New Bitmap(Tools.ResultPanelWidth, Tools.ResultPanelHeight - Tools.ResultM)
+        Using ResultImage As New Bitmap(CInt(Tools.ResultPanelWidth), CInt(Tools.ResultPanelHeight - Tools.ResultM))
             Using ResultGraphic As Graphics = Graphics.FromImage(ResultImage)
                 ResultGraphic.Clear(Config.BackColor)
                 ResultGraphic.DrawString(Result, New Font(Config.FontName, Tools.ResultSize), New SolidBrush(Config.FontColor), Tools.ResultPanelWidth - ResultWidth + _ResultOffset, 0)
@@ -493,7 +493,7 @@ Public Class Main
     ''' </summary>
     Private Sub ToolsDraw()
         If IsQuiting Then Exit Sub
-        Using ToolsImage As New Bitmap(Tools.ToolsPanelWidth, Tools.ToolsPanelHeight)
+        Using ToolsImage As New Bitmap(CInt(Tools.ToolsPanelWidth), CInt(Tools.ToolsPanelHeight))
             Using ToolsGraphic As Graphics = Graphics.FromImage(ToolsImage)
                 ToolsGraphic.Clear(Config.BackColor)
                 For Each Item As Button In Tools.Toolscollection.Where(Function(button As Button) button.Location.Y + button.Height + _ToolsOffset > 0 And button.Location.Y + _ToolsOffset < Tools.ToolsPanelHeight)

@@ -345,7 +345,7 @@ Module Tools
     Public Sub UIConfig()
         ' The layout file is looked up in the directory of the executing assembly. If it is
         ' absent, every default from Load and the field initialisers stays in place.
-        Dim filename As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) & "\CalcUI.xml"
+        Dim filename As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) & "\CalcUI.xml"
         If System.IO.File.Exists(filename) = False Then
             Exit Sub
         End If
