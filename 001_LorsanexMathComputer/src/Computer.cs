@@ -140,7 +140,7 @@ namespace Lorsanex.MathComputer
                     // The right operand runs up to the next operator of the same or lower level
                     // outside brackets. For 2+3×4, + takes 3×4 = 12 and gives 14. Equal levels
                     // stop the run, so they evaluate left to right.
-                    if (inputs[i + 1] is Number || inputs[i + 1] is Function)
+                    if (inputs[i + 1] is Number || inputs[i + 1] is Function || inputs[i + 1] is Bracket)
                     {
                         int bc = 0;
                         int j;
