@@ -488,11 +488,12 @@ Public Class Main
         Return Out
     End Function
     ''' <summary>
-    ''' Also called from the MoveDraw thread, and skipped once quitting has begun. Only buttons that
-    ''' overlap the visible area at the current offset are drawn.
+    ''' Also called from the MoveDraw thread, and skipped once quitting has begun or while Tools.Load
+    ''' has not yet made the keys. Only buttons that overlap the visible area at the current offset
+    ''' are drawn.
     ''' </summary>
     Private Sub ToolsDraw()
-        If IsQuiting Then Exit Sub
+        If IsQuiting Or Tools.Toolscollection Is Nothing Then Exit Sub
         Using ToolsImage As New Bitmap(CInt(Tools.ToolsPanelWidth), CInt(Tools.ToolsPanelHeight))
             Using ToolsGraphic As Graphics = Graphics.FromImage(ToolsImage)
                 ToolsGraphic.Clear(Config.BackColor)
@@ -724,6 +725,7 @@ Public Class Main
     End Sub
     Private Sub MenuItem4_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem4.Click
         Computer.Clear()
+        bc = 0
         Formula = Computer.ToString
     End Sub
     Private Sub MenuItem5_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
