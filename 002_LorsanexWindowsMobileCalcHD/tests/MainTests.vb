@@ -264,7 +264,6 @@ Public Class MainTests
             "<Button><Size>58,48</Size><FontSize>7</FontSize><Special><Key Text=""="">58,98</Key></Special><Location>" &
             String.Concat(names.Select(Function(n, i) $"<{n}>{(i Mod 4) * 60},{(i \ 4) * 50}</{n}>")) & "</Location></Button></UI>")
         Try
-            Config.Load()
             Form = Global.Lorsanex.WindowsMobile.CalcHD.My.MyProject.Forms.Main
             Form.Show()
             Assert.Equal({New Size(240, 40), New Size(240, 60), New Size(240, 300)}, {Form.FormulaPanel.Size, Form.ResultPanel.Size, Form.ToolsPanel.Size})
