@@ -39,7 +39,7 @@ namespace Lorsanex.MathComputer
             {
                 if (lastInput != null)
                 {
-                    if (lastInput is Number)
+                    if (lastInput is Number || lastInput is NumberDeal)
                         throw new ArgumentException("不能连续输入数字。");
                     else if (lastInput is Bracket && ((Bracket)lastInput).Value == BracketType.Right)
                         throw new ArgumentException("不能在反括号后添加数字。");
@@ -49,7 +49,7 @@ namespace Lorsanex.MathComputer
             {
                 if (lastInput != null)
                 {
-                    if (lastInput is Number)
+                    if (lastInput is Number || lastInput is NumberDeal)
                         throw new ArgumentException("不能在数字后添加函数。");
                     else if (lastInput is Bracket && ((Bracket)lastInput).Value == BracketType.Right)
                         throw new ArgumentException("不能在反括号后添加函数。");
@@ -75,7 +75,7 @@ namespace Lorsanex.MathComputer
             {
                 if (((Bracket)input).Value == BracketType.Left)
                 {
-                    if (lastInput is Number)
+                    if (lastInput is Number || lastInput is NumberDeal)
                         throw new ArgumentException("不能在数字后添加括号。");
                     else if (lastInput is Bracket && ((Bracket)lastInput).Value == BracketType.Right)
                         throw new ArgumentException("不能在反括号后添加括号。");
@@ -217,8 +217,9 @@ namespace Lorsanex.MathComputer
                 }
                 else if (input is Function)
                 {
-                    // With a bracket, the function applies to the whole bracketed value. Otherwise
-                    // it applies to the single next number.
+                    // With a bracket, the function applies to the whole bracketed value; with a
+                    // function, to that function and its operand. Otherwise it applies to the single
+                    // next number.
                     if (inputs[i + 1] is Bracket)
                     {
                         Computer computer = new Computer();
@@ -241,6 +242,20 @@ namespace Lorsanex.MathComputer
                             }
                         result = ((Function)input).Compute(computer.Compute());
                         i++;
+                    }
+                    else if (inputs[i + 1] is Function)
+                    {
+                        // The copy ends at the number, or the closing bracket, that ends the inner
+                        // function's operand.
+                        Computer computer = new Computer();
+                        for (int j = i + 1; j < inputs.Count; j++)
+                        {
+                            computer.Add(inputs[j]);
+                            i = j;
+                            if (computer.bc == 0 && (inputs[j] is Number || inputs[j] is Bracket))
+                                break;
+                        }
+                        result = ((Function)input).Compute(computer.Compute());
                     }
                     else
                     {

@@ -65,6 +65,9 @@ namespace Lorsanex.MathComputer.Tests
         [InlineData("Sin", "+", "不能在函数后添加运算符。")]
         [InlineData("2", ")", "括号不成对。")]
         [InlineData("2 +", "!", "只能在数字后添加数字运算符。")]
+        [InlineData("3 !", "2", "不能连续输入数字。")]
+        [InlineData("3 !", "Sin", "不能在数字后添加函数。")]
+        [InlineData("3 !", "(", "不能在数字后添加括号。")]
         [InlineData("2", "?", "不能识别的输入。")]
         public void AddRefusesAnInputOutOfSequence(string before, string token, string message)
         {
@@ -87,6 +90,7 @@ namespace Lorsanex.MathComputer.Tests
         [InlineData("1 + ( 2 ) × 3", 7)]
         [InlineData("10 - ( 2 + 3 ) × 2", 0)]
         [InlineData("1 + 2 × ( 3 ) ^ 2", 19)]
+        [InlineData("√ √ 16 + √ √ ( 80 + 1 ) × 2", 8)]
         [InlineData("", 0)]
         public void ComputeFollowsOperatorLevelsAndBrackets(string expression, double expected)
         {
@@ -150,6 +154,7 @@ namespace Lorsanex.MathComputer.Tests
         [InlineData("√", 16, 4)]
         [InlineData("!", 4.7, 24)]
         [InlineData("!", -3, 1)]
+        [InlineData("!", 21, 51090942171709440000.0)]
         public void GenericInputsCompute(string name, double value, double expected)
         {
             var inputs = new Input[] { new Sin(), new Cos(), new Tan(), new Ln(), new Log(), new Sqrt(), new Factorial() };

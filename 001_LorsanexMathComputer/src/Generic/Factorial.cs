@@ -8,7 +8,7 @@ namespace Lorsanex.MathComputer.Generic
         {
             try
             {
-                long result = 1;
+                double result = 1;
                 // The value is truncated, so 4.7! is 4! = 24. Zero and negatives give 1.
                 for (int i = (int)value; i > 0; i--)
                 {

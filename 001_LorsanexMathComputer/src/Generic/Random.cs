@@ -16,10 +16,12 @@ namespace Lorsanex.MathComputer.Generic
         {
             get
             {
-                System.Random random = new System.Random();
                 return random.NextDouble();
             }
         }
+
+        // One generator for every read: new ones made in quick succession share a clock seed.
+        static readonly System.Random random = new System.Random();
 
         public override string Text
         {
