@@ -15,15 +15,15 @@ Public Class Button
     ''' blank bitmap.
     ''' </summary>
     Public Sub Draw()
-        Using g As Graphics = Graphics.FromImage(_Image)
+        Using g As Graphics = Graphics.FromImage(_Image), Font As New Font(FontName, CType(Tools.ButtonFont, Single)), Brush As New SolidBrush(FontColor)
             If _Down = True Then
                 g.Clear(ButtonDown)
             Else
                 g.Clear(_Color)
             End If
             ' Centres the text. At the default width of 116, text 20 wide starts at x = 48.
-            Dim b As SizeF = g.MeasureString(Text, New Font(FontName, CType(Tools.ButtonFont, Single)))
-            g.DrawString(Text, New Font(FontName, CType(Tools.ButtonFont, Single)), New SolidBrush(FontColor), (Width - b.Width) / 2, (Height - b.Height) / 2)
+            Dim b As SizeF = g.MeasureString(Text, Font)
+            g.DrawString(Text, Font, Brush, (Width - b.Width) / 2, (Height - b.Height) / 2)
         End Using
     End Sub
     Public Sub Click()
@@ -93,6 +93,7 @@ Public Class Button
         Set(ByVal value As Integer)
             _Width = value
             ' Replacing the bitmap discards anything drawn so far.
+            _Image.Dispose()
             _Image = New Bitmap(_Width, _Height)
         End Set
     End Property
@@ -102,6 +103,7 @@ Public Class Button
         End Get
         Set(ByVal value As Integer)
             _Height = value
+            _Image.Dispose()
             _Image = New Bitmap(_Width, _Height)
         End Set
     End Property
@@ -114,6 +116,7 @@ Public Class Button
             ' Both sides are set before one bitmap allocation, avoiding an intermediate size.
             _Width = value.Width
             _Height = value.Height
+            _Image.Dispose()
             _Image = New Bitmap(_Width, _Height)
         End Set
     End Property

@@ -66,7 +66,7 @@ Public Class Main
         ' With nothing typed there is no number to add, so an operator or function can follow a
         ' bracket or another function directly.
         If Result = "" Then Exit Sub
-        If Result.EndsWith(".") Then Result = Result.Substring(0, Result.Length)
+        If Result.EndsWith(".") Then Result = Result.Substring(0, Result.Length - 1)
         Computer.Add(Convert.ToDouble(Result))
         Result = ""
     End Sub
@@ -77,13 +77,14 @@ Public Class Main
             Select Case sender.Text
                 Case "←"
                     ' With no pending digits, backspace removes the last formula item. A number
-                    ' comes back into Result minus its last character, so "12" becomes a pending
-                    ' "1".
+                    ' comes back into Result without its brackets and minus its last character, so
+                    ' "12" becomes a pending "1" and "(-12)" a pending "-1".
                     If Result = "" Or Result.StartsWith("=") Then
                         Dim Input As MathComputer.Input = Computer.LastOrDefault
                         If Input IsNot Nothing Then
                             If TypeOf Input Is MathComputer.Number Then
-                                Result = Input.Text.Substring(0, Input.Text.Length - 1)
+                                Result = Input.Text.Trim("("c, ")"c)
+                                Result = Result.Substring(0, Result.Length - 1)
                             End If
                         End If
                         ' A removed left bracket means one fewer open bracket, and a removed right
@@ -194,18 +195,18 @@ Public Class Main
                     ' SpecialPercent turns "a + b%" or "a - b%" into one SPercent item of value 1
                     ' ± b/100; for example, 10 gives 1.1 or 0.9. The Percent just added and the
                     ' number before it are removed. The Plus or Minus is replaced, and with any
-                    ' other preceding item the number is put back without the Percent. A Number
-                    ' must come right before "%".
+                    ' other preceding item, or none, the number is put back without the Percent. A
+                    ' Number must come right before "%".
                     If Config.SpecialPercent Then
                         Computer.Backspace()
                         Dim LastInput As MathComputer.Number = Computer.Last()
                         Computer.Backspace()
-                        If TypeOf Computer.Last Is MathComputer.Generic.Plus Then
+                        If TypeOf Computer.LastOrDefault Is MathComputer.Generic.Plus Then
                             Computer.Backspace()
                             Dim Input As New SPercent("+" & LastInput.Text & "%")
                             Input.Value = 1 + LastInput.Value / 100
                             Computer.Add(Input)
-                        ElseIf TypeOf Computer.Last Is MathComputer.Generic.Minus Then
+                        ElseIf TypeOf Computer.LastOrDefault Is MathComputer.Generic.Minus Then
                             Computer.Backspace()
                             Dim Input As New SPercent("-" & LastInput.Text & "%")
                             Input.Value = 1 - LastInput.Value / 100
@@ -257,7 +258,7 @@ Public Class Main
                         If TypeOf Computer.LastOrDefault Is MathComputer.Number Or TypeOf Computer.LastOrDefault Is MathComputer.NumberDeal Then Exit Sub
                         If TypeOf Computer.LastOrDefault Is MathComputer.Bracket Then If CType(Computer.LastOrDefault, MathComputer.Bracket).Value = MathComputer.BracketType.Right Then Exit Sub
                     End If
-                    If Result.Contains(".") Then
+                    If Result.Contains(System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator) Then
                         Exit Sub
                     Else
                         ' A point typed first gets a leading zero, giving "0" plus the separator.
@@ -279,8 +280,8 @@ Public Class Main
                     If Result = "0" Then Exit Sub
                     Result = Result & "0"
                 Case "±"
-                    ' Does nothing while no entry is pending.
-                    If Result.Length > 0 Then
+                    ' Does nothing while no entry is pending, and on an answer.
+                    If Result.Length > 0 And Not Result.StartsWith("=") Then
                         If Result.StartsWith("-") Then
                             Result = Result.Substring(1, Result.Length - 1)
                         Else
@@ -316,8 +317,8 @@ Public Class Main
     Private Sub GetResult()
         Dim Result As Double = Computer.Compute
         Dim [Decimal] As String = Result.ToString
-        If [Decimal].Contains(".") Then
-            [Decimal] = [Decimal].Substring([Decimal].IndexOf(".") + 1)
+        If [Decimal].Contains(System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator) Then
+            [Decimal] = [Decimal].Substring([Decimal].IndexOf(System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator) + 1)
             If [Decimal].Length = Config.MaxDecimal + 1 Then
                 Result += 1 / Math.Pow(10, Config.MaxDecimal + 2)
             End If
@@ -334,9 +335,9 @@ Public Class Main
     ''' </summary>
     Private Sub FormulaDraw()
         Using FormulaImage As New Bitmap(FormulaPanel.Width, Tools.FormulaPanelHeight - Tools.FormulaM)
-            Using FormulaGraphic As Graphics = Graphics.FromImage(FormulaImage)
+            Using FormulaGraphic As Graphics = Graphics.FromImage(FormulaImage), Font As New Font(Config.FontName, Tools.FormulaSize), Brush As New SolidBrush(Config.FontColor)
                 FormulaGraphic.Clear(Config.BackColor)
-                FormulaGraphic.DrawString(FormulaShow, New Font(Config.FontName, Tools.FormulaSize), New SolidBrush(Config.FontColor), Tools.FormulaPanelWidth - FormulaWidth + _FormulaOffset, 0)
+                FormulaGraphic.DrawString(FormulaShow, Font, Brush, Tools.FormulaPanelWidth - FormulaWidth + _FormulaOffset, 0)
             End Using
             Using Graphics As Graphics = FormulaPanel.CreateGraphics
                 Graphics.DrawImage(FormulaImage, 0, Tools.FormulaM)
@@ -363,7 +364,9 @@ Public Class Main
     End Property
     ReadOnly Property FormulaWidth() As Integer
         Get
-            Return CreateGraphics.MeasureString(FormulaShow, New Font("Tahoma", Tools.FormulaSize)).Width
+            Using Graphics As Graphics = CreateGraphics(), Font As New Font(Config.FontName, Tools.FormulaSize)
+                Return Graphics.MeasureString(FormulaShow, Font).Width
+            End Using
         End Get
     End Property
     Private Sub Formula_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles FormulaPanel.MouseDown
@@ -399,9 +402,9 @@ Public Class Main
     End Sub
     Private Sub ResultDraw()
         Using ResultImage As New Bitmap(CInt(Tools.ResultPanelWidth), CInt(Tools.ResultPanelHeight - Tools.ResultM))
-            Using ResultGraphic As Graphics = Graphics.FromImage(ResultImage)
+            Using ResultGraphic As Graphics = Graphics.FromImage(ResultImage), Font As New Font(Config.FontName, Tools.ResultSize), Brush As New SolidBrush(Config.FontColor)
                 ResultGraphic.Clear(Config.BackColor)
-                ResultGraphic.DrawString(Result, New Font(Config.FontName, Tools.ResultSize), New SolidBrush(Config.FontColor), Tools.ResultPanelWidth - ResultWidth + _ResultOffset, 0)
+                ResultGraphic.DrawString(Result, Font, Brush, Tools.ResultPanelWidth - ResultWidth + _ResultOffset, 0)
             End Using
             Using ResultPanelGraphic As Graphics = ResultPanel.CreateGraphics
                 ResultPanelGraphic.DrawImage(ResultImage, 0, Tools.ResultM)
@@ -428,7 +431,9 @@ Public Class Main
     End Property
     ReadOnly Property ResultWidth() As Integer
         Get
-            Return CreateGraphics.MeasureString(Result, New Font("Tahoma", Tools.ResultSize)).Width
+            Using Graphics As Graphics = CreateGraphics(), Font As New Font(Config.FontName, Tools.ResultSize)
+                Return Graphics.MeasureString(Result, Font).Width
+            End Using
         End Get
     End Property
     Private _ResultX As Integer

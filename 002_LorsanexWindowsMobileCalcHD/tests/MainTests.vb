@@ -97,6 +97,23 @@ Public Class MainTests
         Press("CE", "(", "2", ")", "3", "±")
         Assert.Equal("", Form.Result)
         Assert.Equal("(2)", Form.Formula)
+        Press("CE", "1", "2", "±", "+", "←", "←")
+        Assert.Equal("-1", Form.Result)
+    End Sub
+
+    <Fact>
+    Public Sub ACommaCultureTakesOneSeparatorAndRoundsAsAPointOne()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Open()
+            Press("0", ",", "0", ",", "0", "1", "2", "5")
+            Assert.Equal("0,00125", Form.Result)
+            Press("=")
+            Assert.Equal("=0,0013", Form.Result)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
@@ -111,6 +128,8 @@ Public Class MainTests
         Press("2", "÷", "3", "=")
         Assert.Equal("2÷3", Form.Formula)
         Assert.Equal("=0.6667", Form.Result)
+        Press("±", "×", "3", "=")
+        Assert.Equal("=2", Form.Result)
     End Sub
 
     <Theory>
@@ -177,6 +196,8 @@ Public Class MainTests
         Assert.Equal("=180", Form.Result)
         Press("2", "×", "1", "0", "%", "=")
         Assert.Equal("=20", Form.Result)
+        Press("5", "%")
+        Assert.Equal("5", Form.Formula)
     End Sub
 
     <Fact>
