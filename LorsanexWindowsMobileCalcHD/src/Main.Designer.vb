@@ -22,13 +22,13 @@ Partial Class Main
         Me.ToolsPanel = New System.Windows.Forms.Panel()
         Me.FormulaPanel = New System.Windows.Forms.Panel()
         Me.FormulaMenu = New System.Windows.Forms.ContextMenu()
-        Me.MenuItem2 = New System.Windows.Forms.MenuItem()
-        Me.MenuItem4 = New System.Windows.Forms.MenuItem()
+        Me.FormulaCopyMenuItem = New System.Windows.Forms.MenuItem()
+        Me.ClearMenuItem = New System.Windows.Forms.MenuItem()
         Me.ResultPanel = New System.Windows.Forms.Panel()
         Me.ResultMenu = New System.Windows.Forms.ContextMenu()
-        Me.MenuItem1 = New System.Windows.Forms.MenuItem()
-        Me.MenuItem5 = New System.Windows.Forms.MenuItem()
-        Me.MenuItem3 = New System.Windows.Forms.MenuItem()
+        Me.ResultCopyMenuItem = New System.Windows.Forms.MenuItem()
+        Me.InsideBracketMenuItem = New System.Windows.Forms.MenuItem()
+        Me.AddLastAnswerMenuItem = New System.Windows.Forms.MenuItem()
         Me.SuspendLayout()
         '
         'ToolsPanel
@@ -48,18 +48,18 @@ Partial Class Main
         '
         'FormulaMenu
         '
-        Me.FormulaMenu.MenuItems.Add(Me.MenuItem2)
-        Me.FormulaMenu.MenuItems.Add(Me.MenuItem4)
-        Me.FormulaMenu.MenuItems.Add(Me.MenuItem5)
-        Me.FormulaMenu.MenuItems.Add(Me.MenuItem3)
+        Me.FormulaMenu.MenuItems.Add(Me.FormulaCopyMenuItem)
+        Me.FormulaMenu.MenuItems.Add(Me.ClearMenuItem)
+        Me.FormulaMenu.MenuItems.Add(Me.InsideBracketMenuItem)
+        Me.FormulaMenu.MenuItems.Add(Me.AddLastAnswerMenuItem)
         '
-        'MenuItem2
+        'FormulaCopyMenuItem
         '
-        Me.MenuItem2.Text = "Copy"
+        Me.FormulaCopyMenuItem.Text = "Copy"
         '
-        'MenuItem4
+        'ClearMenuItem
         '
-        Me.MenuItem4.Text = "Clear"
+        Me.ClearMenuItem.Text = "Clear"
         '
         'ResultPanel
         '
@@ -71,19 +71,19 @@ Partial Class Main
         '
         'ResultMenu
         '
-        Me.ResultMenu.MenuItems.Add(Me.MenuItem1)
+        Me.ResultMenu.MenuItems.Add(Me.ResultCopyMenuItem)
         '
-        'MenuItem1
+        'ResultCopyMenuItem
         '
-        Me.MenuItem1.Text = "Copy"
+        Me.ResultCopyMenuItem.Text = "Copy"
         '
-        'MenuItem5
+        'InsideBracketMenuItem
         '
-        Me.MenuItem5.Text = "Inside Bracket"
+        Me.InsideBracketMenuItem.Text = "Inside Bracket"
         '
-        'MenuItem3
+        'AddLastAnswerMenuItem
         '
-        Me.MenuItem3.Text = "Add Last Answer"
+        Me.AddLastAnswerMenuItem.Text = "Add Last Answer"
         '
         'Main
         '
@@ -104,11 +104,11 @@ Partial Class Main
     Friend WithEvents FormulaPanel As System.Windows.Forms.Panel
     Friend WithEvents ResultPanel As System.Windows.Forms.Panel
     Friend WithEvents ResultMenu As System.Windows.Forms.ContextMenu
-    Friend WithEvents MenuItem1 As System.Windows.Forms.MenuItem
+    Friend WithEvents ResultCopyMenuItem As System.Windows.Forms.MenuItem
     Friend WithEvents FormulaMenu As System.Windows.Forms.ContextMenu
-    Friend WithEvents MenuItem2 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem4 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem5 As System.Windows.Forms.MenuItem
-    Friend WithEvents MenuItem3 As System.Windows.Forms.MenuItem
+    Friend WithEvents FormulaCopyMenuItem As System.Windows.Forms.MenuItem
+    Friend WithEvents ClearMenuItem As System.Windows.Forms.MenuItem
+    Friend WithEvents InsideBracketMenuItem As System.Windows.Forms.MenuItem
+    Friend WithEvents AddLastAnswerMenuItem As System.Windows.Forms.MenuItem
 
 End Class

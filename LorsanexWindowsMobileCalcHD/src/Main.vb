@@ -522,13 +522,13 @@ Public Class Main
     ''' <summary>
     ''' Set when this gesture flips the page, so releasing over a button does not also click it.
     ''' </summary>
-    Private _ToolsFilp As Boolean
+    Private _ToolsFlip As Boolean
     Private _ToolsMoveStart As Integer
     Private Sub Tools_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles ToolsPanel.MouseDown
         _ToolsY = e.Y
         _ToolsMoveStart = e.Y
         _ToolsButton = Tools.Toolscollection.Where(Function(button As Button) button.Location.X <= e.X And button.Location.X + button.Width >= e.X And button.Location.Y + _ToolsOffset <= e.Y And button.Location.Y + button.Height + _ToolsOffset >= e.Y).FirstOrDefault
-        _ToolsFilp = False
+        _ToolsFlip = False
         If _ToolsButton Is Nothing Then Exit Sub
         _ToolsButton.Down()
         _ToolsButton.Draw()
@@ -581,7 +581,7 @@ Public Class Main
             ' anything less snaps back. For example, with 100, offset -150 flips and -50 returns.
             If _ToolsOffset < -Config.SlidePixels Then
                 Tools_MoveToBack()
-                _ToolsFilp = True
+                _ToolsFlip = True
             ElseIf _ToolsOffset <> 0 Then
                 Tools_MoveToFront()
             End If
@@ -590,13 +590,13 @@ Public Class Main
             ' to the front.
             If _ToolsOffset > -Tools.ToolsPanelHeight + Config.SlidePixels Then
                 Tools_MoveToFront()
-                _ToolsFilp = True
+                _ToolsFlip = True
             ElseIf _ToolsOffset <> -Tools.ToolsPanelHeight Then
                 Tools_MoveToBack()
             End If
         End If
         If _ToolsButton Is Nothing Then Exit Sub
-        If _ToolsFilp Then Exit Sub
+        If _ToolsFlip Then Exit Sub
         ' Clicks only when released over the same button that was pressed. AutoSlide then returns
         ' the sheet to its default page.
         If _ToolsButton Is Tools.Toolscollection.Where(Function(button As Button) button.Location.X <= e.X And button.Location.X + button.Width >= e.X And button.Location.Y + _ToolsOffset <= e.Y And button.Location.Y + button.Height + _ToolsOffset >= e.Y).FirstOrDefault Then
@@ -718,22 +718,22 @@ Public Class Main
     ''' <summary>
     ''' The answer is copied without its "=".
     ''' </summary>
-    Private Sub MenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem1.Click
+    Private Sub ResultCopyMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ResultCopyMenuItem.Click
         If Result.StartsWith("=") Then
             Clipboard.SetDataObject(Result.Substring(1))
         Else
             Clipboard.SetDataObject(Result)
         End If
     End Sub
-    Private Sub MenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem2.Click
+    Private Sub FormulaCopyMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FormulaCopyMenuItem.Click
         Clipboard.SetDataObject(Computer.ToString)
     End Sub
-    Private Sub MenuItem4_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem4.Click
+    Private Sub ClearMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ClearMenuItem.Click
         Computer.Clear()
         bc = 0
         Formula = Computer.ToString
     End Sub
-    Private Sub MenuItem5_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MenuItem5.Click
+    Private Sub InsideBracketMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles InsideBracketMenuItem.Click
         ' Only applies to a shown answer. Result is cleared so new input follows the bracketed
         ' formula.
         If Result.StartsWith("=") Then
@@ -745,7 +745,7 @@ Public Class Main
     ''' <summary>
     ''' Errors from Add are ignored, and the formula is then not redrawn.
     ''' </summary>
-    Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
+    Private Sub AddLastAnswerMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddLastAnswerMenuItem.Click
         Try
             Computer.Add(LastAnswer)
             Formula = Computer.ToString
