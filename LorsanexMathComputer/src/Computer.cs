@@ -224,22 +224,21 @@ namespace Lorsanex.MathComputer
                     {
                         Computer computer = new Computer();
                         int bc = 0;
-                        if (inputs[i + 1] is Bracket)
-                            for (int j = i + 2; j < inputs.Count; j++)
+                        for (int j = i + 2; j < inputs.Count; j++)
+                        {
+                            if (inputs[j] is Bracket)
                             {
-                                if (inputs[j] is Bracket)
-                                {
-                                    if (((Bracket)inputs[j]).Value == BracketType.Right)
-                                        if (bc == 0)
-                                            break;
-                                        else
-                                            bc--;
+                                if (((Bracket)inputs[j]).Value == BracketType.Right)
+                                    if (bc == 0)
+                                        break;
                                     else
-                                        bc++;
-                                }
-                                computer.Add(inputs[j]);
-                                i = j;
+                                        bc--;
+                                else
+                                    bc++;
                             }
+                            computer.Add(inputs[j]);
+                            i = j;
+                        }
                         result = ((Function)input).Compute(computer.Compute());
                         i++;
                     }

@@ -15,7 +15,7 @@ Public Class Button
     ''' blank bitmap.
     ''' </summary>
     Public Sub Draw()
-        Using g As Graphics = Graphics.FromImage(_Image), Font As New Font(FontName, CType(Tools.ButtonFont, Single)), Brush As New SolidBrush(FontColor)
+        Using g As Graphics = Graphics.FromImage(_Image), Font As New Font(FontName, Tools.ButtonFont), Brush As New SolidBrush(FontColor)
             If _Down = True Then
                 g.Clear(ButtonDown)
             Else
@@ -109,8 +109,7 @@ Public Class Button
     End Property
     Public Property Size() As Drawing.Size
         Get
-            Dim b As New Size(Width, Height)
-            Return b
+            Return New Size(Width, Height)
         End Get
         Set(ByVal value As Drawing.Size)
             ' Both sides are set before one bitmap allocation, avoiding an intermediate size.
